@@ -1,0 +1,84 @@
+using System;
+using System.ComponentModel;
+using System.Globalization;
+
+namespace MelbeTia.ServerControls
+{
+	public class ScrollItemConverter : ExpandableObjectConverter
+	{
+		public override bool CanConvertFrom(ITypeDescriptorContext context, Type sourceType) 
+		{
+			if (sourceType == typeof(string))
+			{
+				return true;
+			}
+			return base.CanConvertFrom(context, sourceType);
+		}
+		
+		public override bool CanConvertTo(ITypeDescriptorContext context, Type destinationType) 
+		{
+			if (destinationType == typeof(string))
+			{
+				return true;
+			}
+			return base.CanConvertTo(context, destinationType);
+		}
+		
+		public override object ConvertFrom(ITypeDescriptorContext context, CultureInfo culture, object value) 
+		{
+			if (value == null)
+			{
+				return new ScrollItemState();
+			}
+			if (value is string)
+			{
+				string text = (string)value;
+				if (text.Length == 0)
+				{
+					return new ScrollItemState();
+				}
+				// Splits on the first character of the culture's list separator and accepts
+				// exactly one field, so text that contains that character is rejected.
+				string[] textArray = text.Split(culture.TextInfo.ListSeparator[0]);
+				if (textArray.Length != 1)
+				{
+					throw new ArgumentException("Invalid ScrollItemState", "value");
+				}
+				TypeConverter converter1 = TypeDescriptor.GetConverter(typeof(string));
+				return new ScrollItemState(
+					(string)converter1.ConvertFromString(context, culture, textArray[0]));
+			}
+			return base.ConvertFrom(context, culture, value);
+		}
+		
+		public override object ConvertTo(ITypeDescriptorContext context, CultureInfo culture, object value, Type destinationType) 
+		{
+			if ((value != null) && !(value is ScrollItemState))
+			{
+				throw new ArgumentException("Invalid ScrollItemState", "value");
+			}
+			if (destinationType == typeof(string))
+			{
+				if (value == null)
+				{
+					// Null and empty states both become an empty string, and an empty string
+					// converts back to an empty state.
+					return string.Empty;
+				}
+				ScrollItemState state1 = (ScrollItemState)value;
+				if (state1.IsEmpty)
+				{
+					return string.Empty;
+				}
+				// Fetches the int converter even though Text is a string.
+				TypeConverter converter1 = TypeDescriptor.GetConverter(typeof(int));
+				return string.Join(culture.TextInfo.ListSeparator, new string[1] 
+				{
+					converter1.ConvertToString(context, culture, state1.Text)
+				});
+			}
+			return base.ConvertTo(context, culture, value, destinationType);
+		}
+
+	}
+}
