@@ -144,7 +144,7 @@ Public Class ShowNews
                 NitroScroll1.FadeStartColor = System.Drawing.ColorTranslator.FromHtml(bgcolor)
                 NitroScroll1.FadeEndColor = System.Drawing.ColorTranslator.FromHtml(fgcolor)
             Case "Scroll"
-                NitroScroll1.Mode = ScrollMode.ScrollUp
+                NitroScroll1.Mode = ScrollMode.Scroll
         End Select
         If dsDetails.Tables.Count > 0 Then
             For Each row In dvDetails
