@@ -1,6 +1,5 @@
 Imports System.Net
 Imports System.Net.Http
-Imports System.Text.RegularExpressions
 
 ''' <summary>
 ''' Speaks HTTP to the site as a browser does: keeps cookies, follows redirects and posts the
@@ -62,7 +61,7 @@ Public Class Browser
             If chosen IsNot Nothing Then fields(Attr(m.Value, "name")) = Attr(chosen, "value")
         Next
         For Each m As Match In Regex.Matches(Html, "<textarea\b([^>]*)>(.*?)</textarea>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
-            fields(Attr(m.Groups(1).Value, "name")) = WebUtility.HtmlDecode(m.Groups(2).Value)
+            fields(Attr(m.Groups(1).Value, "name")) = WebUtility.HtmlDecode(Regex.Replace(m.Groups(2).Value, "^\r?\n", ""))
         Next
         Return fields
     End Function
