@@ -51,7 +51,11 @@ http {
 EOF
   fastcgi-mono-server4 /applications=/:"$dir" /socket=tcp:127.0.0.1:"$fcgi" > "$tmp/fastcgi.log" 2>&1 &
   pids+=($!)
-  nginx -c "$tmp/nginx.conf" -p "$tmp" &
+  nginx -c "$tmp/nginx.conf" -p "$tmp" > "$tmp/nginx.log" 2>&1 &
+  pids+=($!)
+  # stop when whoever started this (a shell, a test run) is gone
+  local parent=$PPID
+  (while kill -0 "$parent" 2>/dev/null; do sleep 2; done; kill $$) &
   pids+=($!)
   wait
 }

@@ -23,7 +23,7 @@ Public Class Browser
 
     ''' <summary>Posts the form with the given name/value pairs set over the page's own fields.</summary>
     Public Function Post(ParamArray ByVal pairs As String()) As String
-        Dim fields = FormFields()
+        Dim fields = Me.Fields()
         For i = 0 To pairs.Length - 1 Step 2
             fields(pairs(i)) = pairs(i + 1)
         Next
@@ -46,23 +46,23 @@ Public Class Browser
         Return If(m.Success, WebUtility.HtmlDecode(m.Groups(1).Value), Nothing)
     End Function
 
-    Private Function FormFields() As Dictionary(Of String, String)
-        Dim fields As New Dictionary(Of String, String)
+    Public Function Fields() As Dictionary(Of String, String)
+        Dim found As New Dictionary(Of String, String)
         For Each m As Match In Regex.Matches(Html, "<input\b[^>]*>", RegexOptions.IgnoreCase)
             Dim type = If(Attr(m.Value, "type"), "text").ToLower()
             Dim name = Attr(m.Value, "name")
             If name Is Nothing OrElse type = "submit" OrElse type = "image" Then Continue For
             If (type = "checkbox" OrElse type = "radio") AndAlso Attr(m.Value, "checked") Is Nothing Then Continue For
-            fields(name) = If(Attr(m.Value, "value"), If(type = "checkbox", "on", ""))
+            found(name) = If(Attr(m.Value, "value"), If(type = "checkbox", "on", ""))
         Next
         For Each m As Match In Regex.Matches(Html, "<select\b[^>]*>.*?</select>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             Dim options = Regex.Matches(m.Value, "<option\b[^>]*>", RegexOptions.IgnoreCase).Cast(Of Match)().Select(Function(o) o.Value).ToList()
             Dim chosen = If(options.FirstOrDefault(Function(o) Attr(o, "selected") IsNot Nothing), options.FirstOrDefault())
-            If chosen IsNot Nothing Then fields(Attr(m.Value, "name")) = Attr(chosen, "value")
+            If chosen IsNot Nothing Then found(Attr(m.Value, "name")) = Attr(chosen, "value")
         Next
         For Each m As Match In Regex.Matches(Html, "<textarea\b([^>]*)>(.*?)</textarea>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
-            fields(Attr(m.Groups(1).Value, "name")) = WebUtility.HtmlDecode(Regex.Replace(m.Groups(2).Value, "^\r?\n", ""))
+            found(Attr(m.Groups(1).Value, "name")) = WebUtility.HtmlDecode(Regex.Replace(m.Groups(2).Value, "^\r?\n", ""))
         Next
-        Return fields
+        Return found
     End Function
 End Class

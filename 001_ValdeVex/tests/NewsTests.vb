@@ -8,7 +8,7 @@ Public Class NewsTests
     Public Sub New(ByVal site As SiteFixture)
         Me.site = site
         site.ResetData()
-        File.WriteAllText(site.DataPath("zones.xml"), "<zones><zone><id>1</id><description>Start page</description></zone><zone><id>2</id><description>Sports</description></zone></zones>")
+        site.WriteZones("1|Start page", "2|Sports")
     End Sub
 
     Private Function News() As DataTable
@@ -48,8 +48,7 @@ Public Class NewsTests
 
     <Fact>
     Public Sub NewIdIsTheHighestPlusOne()
-        Dim item = "<newsitem><newsid>{0}</newsid><newstitle /><newssum /><newscontent /><datefrom>2025-01-01</datefrom><dateto>2025-01-01</dateto><newssource /><user>admin</user><zone>1</zone></newsitem>"
-        File.WriteAllText(site.DataPath("news.xml"), "<news>" & String.Format(item, 7) & String.Format(item, 3) & "</news>")
+        site.WriteNews("7|a|2025-01-01|2025-01-01|1", "3|b|2025-01-01|2025-01-01|1")
         AddNews(Admin(), "Next", today, today, "1")
         Assert.Equal("8", News().Rows(2)("newsid").ToString())
     End Sub

@@ -49,6 +49,15 @@ Public Class SiteFixture
         Return Path.Combine(SiteDir, "data", file)
     End Function
 
+    ''' <summary>Writes news.xml with one item for each "id|title|from|to|zone".</summary>
+    Public Sub WriteNews(ParamArray ByVal items As String())
+        File.WriteAllText(DataPath("news.xml"), "<news>" & String.Concat(items.Select(Function(i) String.Format("<newsitem><newsid>{0}</newsid><newstitle>{1}</newstitle><newssum>{1} sum</newssum><newscontent>{1} text</newscontent><datefrom>{2}</datefrom><dateto>{3}</dateto><newssource /><user>admin</user><zone>{4}</zone></newsitem>", DirectCast(i.Split("|"c), Object())))) & "</news>")
+    End Sub
+
+    Public Sub WriteZones(ParamArray ByVal zones As String())
+        File.WriteAllText(DataPath("zones.xml"), "<zones>" & String.Concat(zones.Select(Function(z) String.Format("<zone><id>{0}</id><description>{1}</description></zone>", DirectCast(z.Split("|"c), Object())))) & "</zones>")
+    End Sub
+
     Private Shared Sub CopyFolder(ByVal source As String, ByVal target As String)
         Directory.CreateDirectory(target)
         For Each f In Directory.GetFiles(source)
