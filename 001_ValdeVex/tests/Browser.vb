@@ -30,6 +30,12 @@ Public Class Browser
         Return Load(client.PostAsync(Url, New FormUrlEncodedContent(fields)).Result)
     End Function
 
+    ''' <summary>Clicks the nth postback link (a LinkButton, a grid command) that reads text, with the given fields set.</summary>
+    Public Function Click(ByVal text As String, ByVal nth As Integer, ParamArray ByVal pairs As String()) As String
+        Dim links = Regex.Matches(Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)""[^>]*>" & text & "</a>")
+        Return Post({"__EVENTTARGET", links(nth).Groups(1).Value}.Concat(pairs).ToArray())
+    End Function
+
     Public Function Login(ByVal name As String, ByVal password As String) As String
         [Get]("default.aspx")
         Return Post("txtName", name, "txtPassword", password, "Button1", "Log in")

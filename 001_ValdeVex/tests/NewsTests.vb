@@ -61,9 +61,9 @@ Public Class NewsTests
         b.Get("news_frame.aspx")
         Assert.Equal({"Over:old", "Welcome:active", "Coming:comming"}, Titles(b).Zip(Regex.Matches(b.Html, "images/(\w+)\.gif").Cast(Of Match), Function(t, m) t & ":" & m.Groups(1).Value))
 
-        b.Post("__EVENTTARGET", "newsgrid$ctl01$ctl00")
+        b.Click("Title", 0)
         Assert.Equal({"Coming", "Over", "Welcome"}, Titles(b))
-        b.Post("__EVENTTARGET", "newsgrid$ctl01$ctl00")
+        b.Click("Title", 0)
         Assert.Equal({"Welcome", "Over", "Coming"}, Titles(b))
 
         For Each pair In {"Active:Welcome", "Old:Over", "Coming:Coming"}
