@@ -70,7 +70,8 @@ case "${1:-}" in
     echo "Open http://127.0.0.1:$port/ (Ctrl+C stops it)"
     serve "$site" "$port" ;;
   example)
-    build
+    dotnet build "$root/002_MelbeTiaServerControls/src/MelbeTia.ServerControls.csproj" -nologo -v q \
+      -o "$root/002_MelbeTiaServerControls/example/bin"
     echo "Open http://127.0.0.1:${2:-8090}/ (Ctrl+C stops it)"
     serve "$root/002_MelbeTiaServerControls/example" "${2:-8090}" ;;
   check)

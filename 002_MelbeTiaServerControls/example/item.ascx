@@ -1,0 +1,2 @@
+<%@ Control %>
+Fourth item, from a user control: <%= DateTime.Now.ToString("HH:mm:ss") %>
