@@ -31,6 +31,7 @@ Public Class ShowNews
     Dim tickermode As String
     Dim bold As Boolean
     Dim italic As Boolean
+    Protected zone As Integer
     Dim col As Color = New Color()
     Dim fon As FontUnit = New FontUnit()
 
@@ -66,7 +67,16 @@ Public Class ShowNews
 
     Sub GetSettings()
         dsSettings.ReadXml(MapPath("data/settings.xml"))
-        Dim dvsettings As New DataView(dsSettings.Tables("header"))
+        zone = CInt(Request.QueryString("zone"))
+        If zone = 0 Then
+            zone = 1
+        End If
+        Dim dvsettings As New DataView(dsSettings.Tables("zone"))
+        dvsettings.RowFilter = "id = " & zone
+        If dvsettings.Count = 0 Then
+            setDefault()
+            Exit Sub
+        End If
         showdates = dvsettings(0).Item("show-date")
         showticker = dvsettings(0).Item("use-ticker")
         scrollspeed = dvsettings(0).Item("scrollspeed")
@@ -89,12 +99,36 @@ Public Class ShowNews
         BodyTag.Attributes.Add("TopMargin", dvsettings(0).Item("padding"))
     End Sub
 
+    ' The defaults that NewsSettings offers for a zone with no saved row.
+    Sub setDefault()
+        showdates = 1
+        showticker = 1
+        scrollspeed = 2000
+        scrolldelay = 2000
+        docwidth = 200
+        docheight = 200
+        borderwidth = 1
+        bgcolor = "#FFFFFF"
+        fontname = "Arial"
+        fontsize = 3
+        fgcolor = "#000000"
+        bdcolor = "#FFFFFF"
+        bold = False
+        italic = False
+        sorting = 0
+        showsum = 0
+        tickermode = "Fade"
+        itemnumber = 10
+        BodyTag.Attributes.Add("LeftMargin", "5")
+        BodyTag.Attributes.Add("TopMargin", "5")
+    End Sub
+
     Sub GetNews()
         dsDetails.ReadXml(MapPath("data/news.xml"))
         If dsDetails.Tables.Count > 0 Then
             dvDetails = New DataView(dsDetails.Tables("newsitem"))
-            Dim getDate As String = DateTime.Now.ToString("yy'-'MM'-'dd")
-            dvDetails.RowFilter = "datefrom <= '" & getDate & "' And dateto >= '" & getDate & "'"
+            Dim getDate As String = DateTime.Now.ToShortDateString()
+            dvDetails.RowFilter = "zone = " & zone & " And datefrom <= '" & getDate & "' And dateto >= '" & getDate & "'"
             If sorting = 0 Then
                 dvDetails.Sort = "datefrom asc"
             Else
@@ -158,7 +192,7 @@ Public Class ShowNews
                 End If
                 If bold = True Then finalitem = "<b>" & finalitem & "</b>"
                 If italic = True Then finalitem = "<i>" & finalitem & "</i>"
-                finalitem = finalitem & "<br /><a class='readmore' href='showdetails.aspx?id=" & row("newsid") & "' target='_blank'>[Read more...]</a>"
+                finalitem = finalitem & "<br /><a class='readmore' href='showdetails.aspx?id=" & row("newsid") & "&zone=" & zone & "' target='_blank'>[Read more...]</a>"
                 NitroScroll1.Items.Add(finalitem)
             Next
         Else

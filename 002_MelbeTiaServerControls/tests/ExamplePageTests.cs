@@ -98,7 +98,7 @@ public class ExamplePageTests : IClassFixture<ExampleSite>
 			shown.Add(Regex.Match(html, "(First|Second|Fourth) item").Value);
 			Dictionary<string, string> form = Regex.Matches(html, "<input type=\"hidden\" name=\"([^\"]+)\" id=\"[^\"]+\" value=\"([^\"]*)\"").Cast<Match>()
 				.ToDictionary(m => m.Groups[1].Value, m => WebUtility.HtmlDecode(m.Groups[2].Value));
-			form["__EVENTTARGET"] = Regex.Match(html, "__doPostBack\\(&#39;([^&]+)&#39;,&#39;&#39;\\)\">Next-&gt;</a>").Groups[1].Value;
+			form["__EVENTTARGET"] = Regex.Match(html, "__doPostBack\\(&#39;([^&]+)&#39;,&#39;&#39;\\)\">Next-></a>").Groups[1].Value;
 			html = client.PostAsync(site.BaseUrl + "default.aspx", new FormUrlEncodedContent(form)).Result.Content.ReadAsStringAsync().Result;
 		}
 		Assert.Equal(new[] { "First item", "Second item", "Fourth item", "First item" }, shown);
