@@ -12,9 +12,7 @@ Public Class NewsTests
     End Sub
 
     Private Function News() As DataTable
-        Dim ds As New DataSet()
-        ds.ReadXml(site.DataPath("news.xml"))
-        Return ds.Tables("newsitem")
+        Return site.Table("news.xml", "newsitem")
     End Function
 
     Private Function Admin() As Browser

@@ -49,6 +49,13 @@ Public Class SiteFixture
         Return Path.Combine(SiteDir, "data", file)
     End Function
 
+    ''' <summary>Reads a table of a data file as the site does.</summary>
+    Public Function Table(ByVal file As String, ByVal name As String) As Data.DataTable
+        Dim ds As New Data.DataSet()
+        ds.ReadXml(DataPath(file))
+        Return ds.Tables(name)
+    End Function
+
     ''' <summary>Writes news.xml with one item for each "id|title|from|to|zone".</summary>
     Public Sub WriteNews(ParamArray ByVal items As String())
         File.WriteAllText(DataPath("news.xml"), "<news>" & String.Concat(items.Select(Function(i) String.Format("<newsitem><newsid>{0}</newsid><newstitle>{1}</newstitle><newssum>{1} sum</newssum><newscontent>{1} text</newscontent><datefrom>{2}</datefrom><dateto>{3}</dateto><newssource /><user>admin</user><zone>{4}</zone></newsitem>", DirectCast(i.Split("|"c), Object())))) & "</news>")

@@ -11,9 +11,7 @@ Public Class UserTests
     End Sub
 
     Private Function Users() As String()
-        Dim ds As New DataSet()
-        ds.ReadXml(site.DataPath("users.xml"))
-        Return ds.Tables("user").Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {"name", "first", "password", "type"}.Select(Function(c) CStr(r(c))))).ToArray()
+        Return site.Table("users.xml", "user").Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", {"name", "first", "password", "type"}.Select(Function(c) CStr(r(c))))).ToArray()
     End Function
 
     <Fact>

@@ -13,14 +13,8 @@ Public Class ZoneTests
         b.Login("admin", "admin")
     End Sub
 
-    Private Function Table(ByVal file As String, ByVal name As String) As DataTable
-        Dim ds As New DataSet()
-        ds.ReadXml(site.DataPath(file))
-        Return ds.Tables(name)
-    End Function
-
     Private Function ZoneRows() As String()
-        Return Table("zones.xml", "zone").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("id")) & ":" & CStr(r("description"))).ToArray()
+        Return site.Table("zones.xml", "zone").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("id")) & ":" & CStr(r("description"))).ToArray()
     End Function
 
     <Fact>
@@ -63,7 +57,7 @@ Public Class ZoneTests
         f = b.Fields()
         Assert.Equal({"List", "10", "200", "Yes", "Tahoma"}, {"show_ticker", "itemnumber", "width", "dshow_date", "dfont"}.Select(Function(k) f(k)))
         b.Post("save", "Save")
-        Assert.Equal({"1:320:Scroll", "5:200:Fade"}, Table("settings.xml", "zone").Rows.Cast(Of DataRow).Select(Function(r) r("id") & ":" & r("width") & ":" & r("mode")))
+        Assert.Equal({"1:320:Scroll", "5:200:Fade"}, site.Table("settings.xml", "zone").Rows.Cast(Of DataRow).Select(Function(r) r("id") & ":" & r("width") & ":" & r("mode")))
     End Sub
 
     <Fact>
