@@ -54,6 +54,8 @@ Public Class Zones
                 txtDesc.Text = dvZones(rowIndex).Item("description").ToString
                 lblRegister.Text = Server.HtmlEncode("<%@ Register TagPrefix='EZNews' TagName='News' Src='shownews.ascx' %>")
                 lblTag.Text = Server.HtmlEncode("<EZNews:News zone='" + dvZones(rowIndex).Item("id").ToString + "' runat='server'/>")
+                lblTag.Visible = True
+                Label3.Visible = True
                 txtId.Text = dvZones(rowIndex).Item("id").ToString
 
             End If

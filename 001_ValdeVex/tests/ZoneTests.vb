@@ -21,8 +21,9 @@ Public Class ZoneTests
     Public Sub NewZoneGetsTheNextIdAndRenamingKeepsIt()
         b.Get("zones.aspx")
         b.Post("btnNew", "New zone")
-        b.Post("txtDesc", "Gamma", "btnSave", "Save")
-        Assert.Equal({"1:Alpha", "5:Beta", "6:Gamma"}, ZoneRows())
+        b.Post("txtDesc", "Able", "btnSave", "Save")
+        Assert.Equal({"1:Alpha", "5:Beta", "6:Able"}, ZoneRows())
+        Assert.Contains("News zone=&#39;6&#39;", b.Html)
 
         b.Get("zones.aspx")
         b.Post("__EVENTTARGET", "cmbZones", "cmbZones", "6")
