@@ -25,7 +25,7 @@ Public Class NewsDelete
       dvDetails = New DataView(dsDetails.Tables("newsitem"))
       dvDetails.Sort = "newsid"
       rowIndex = dvDetails.Find(newsid)
-      news_titel.Text = dvDetails(rowIndex)("newstitle").ToString()
+      If rowIndex <> -1 Then news_titel.Text = dvDetails(rowIndex)("newstitle").ToString()
     End If
   End Sub
 
@@ -35,7 +35,7 @@ Public Class NewsDelete
     dvDetails.Sort = "newsid"
     newsid = CType(news_id.Text, Integer)
     rowIndex = dvDetails.Find(newsid)
-    dvDetails(rowIndex).Delete()
+    If rowIndex <> -1 Then dvDetails(rowIndex).Delete()
     dsDetails.WriteXml(MapPath("data/news.xml"))
     Response.Redirect("news_frame.aspx")
 

@@ -66,7 +66,7 @@ Public Class NewsDetails
           todate.SelectedDate = dvDetails(rowIndex)("dateto")
           todate.VisibleDate = todate.SelectedDate
           news_source.Text = dvDetails(rowIndex)("newssource").ToString()
-          show_zones.Items.FindByValue(dvDetails(rowIndex)("zone")).Selected = True
+          show_zones.SelectedIndex = show_zones.Items.IndexOf(show_zones.Items.FindByValue(dvDetails(rowIndex)("zone")))
         End If
       Else
         news_id.Text = "0"
@@ -178,6 +178,10 @@ Public Class NewsDetails
 
               dsDetails_.Tables("newsitem").Rows(rowIndex)("newscontent") = FCKeditor1.Value
               dsDetails_.Tables("newsitem").Rows(rowIndex)("newssource") = news_source.Text
+              If Session("user") = "" Then
+                  Session.Abandon()
+                  Response.Redirect("timeout.aspx")
+              End If
               dsDetails_.Tables("newsitem").Rows(rowIndex)("user") = Session("user").ToString()
 
               dsDetails_.Tables("newsitem").Rows(rowIndex)("zone") = show_zones.SelectedItem.Value

@@ -44,9 +44,9 @@ Public Class NewsFrame
       filter = CType(ViewState("Filter"), String)
       If Session("User_type") <> "Administrator" Then
         If filter = "" Then
-          filter = "user = '" & Session("user") & "'"
+          filter = "user = '" & Replace(CStr(Session("user")), "'", "''") & "'"
         Else
-          filter = filter + " AND user = '" & Session("user") & "'"
+          filter = filter + " AND user = '" & Replace(CStr(Session("user")), "'", "''") & "'"
 
         End If
       End If

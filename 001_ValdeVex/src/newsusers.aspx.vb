@@ -100,7 +100,7 @@ Public Class NewsUsers
         dvuser = New DataView(dsuser.Tables("user"))
         dvuser.Sort = "name"
         rowindex = dvuser.Find(username)
-        dvuser(rowindex).Row.Delete()
+        If rowindex <> -1 Then dvuser(rowindex).Row.Delete()
         dsuser.WriteXML(MapPath("data/users.xml"))
         BindGrid()
     End Sub

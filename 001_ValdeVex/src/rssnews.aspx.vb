@@ -50,7 +50,7 @@ Public Class RSSNews
             xtw.WriteStartElement("item")
            xtw.WriteElementString("title", CType(r("newstitle"), String))
            xtw.WriteElementString("description", CType(r("newssum"), String))
-		   xtw.WriteElementString("link", CType("showdetails.aspx?id=" & r("newsid"), String))
+		   xtw.WriteElementString("link", CType(fullQualAppPath & "/showdetails.aspx?id=" & r("newsid"), String))
            xtw.WriteElementString("pubDate", CType(r("datefrom"), String))
             xtw.WriteEndElement()
 		Next

@@ -86,6 +86,7 @@ Public Class Zones
             If dvZones.Count > 0 Then
                 dvZones.Sort = "id"
                 rowIndex = dvZones.Find(id)
+                If rowIndex <> -1 Then rowIndex = dsZones.Tables("zone").Rows.IndexOf(dvZones(rowIndex).Row)
             Else
                 Dim dtCategory As New DataTable("zone")
                 dtCategory.Columns.Add("id")

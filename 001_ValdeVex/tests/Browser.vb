@@ -7,13 +7,14 @@ Imports System.Net.Http
 ''' </summary>
 Public Class Browser
     Private ReadOnly client As HttpClient
+    Private ReadOnly cookies As New CookieContainer()
     Private ReadOnly baseUrl As String
     Public Html As String
     Public Url As Uri
 
     Public Sub New(ByVal baseUrl As String, Optional ByVal userAgent As String = "Mozilla/5.0")
         Me.baseUrl = baseUrl
-        client = New HttpClient(New HttpClientHandler() With {.CookieContainer = New CookieContainer()})
+        client = New HttpClient(New HttpClientHandler() With {.CookieContainer = cookies})
         client.DefaultRequestHeaders.UserAgent.ParseAdd(userAgent)
     End Sub
 
@@ -35,6 +36,11 @@ Public Class Browser
         Dim links = Regex.Matches(Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)""[^>]*>" & text & "</a>")
         Return Post({"__EVENTTARGET", links(nth).Groups(1).Value}.Concat(pairs).ToArray())
     End Function
+
+    ''' <summary>Drops the session cookie and keeps the login, as when the session times out first.</summary>
+    Public Sub LoseSession()
+        cookies.GetCookies(New Uri(baseUrl))("ASP.NET_SessionId").Expired = True
+    End Sub
 
     Public Function Login(ByVal name As String, ByVal password As String) As String
         [Get]("default.aspx")

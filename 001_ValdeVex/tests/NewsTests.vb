@@ -42,6 +42,12 @@ Public Class NewsTests
 
         AddNews(b, "", today, today, "1")
         Assert.Equal(2, News().Rows.Count)
+
+        b.Get("news_details.aspx?id=1")
+        b.LoseSession()
+        b.Post("news_titel", "Late", "save", "Save")
+        Assert.EndsWith("/timeout.aspx", b.Url.AbsolutePath)
+        Assert.Equal("Renamed", News().Rows(0)("newstitle"))
     End Sub
 
     <Fact>
@@ -75,9 +81,9 @@ Public Class NewsTests
 
     <Fact>
     Public Sub ModeratorListsOnlyHisOwnItems()
-        File.WriteAllText(site.DataPath("users.xml"), File.ReadAllText(site.DataPath("users.xml")).Replace("</users>", "<user><name>mod</name><password>pw</password><type>Moderator</type></user></users>"))
+        File.WriteAllText(site.DataPath("users.xml"), File.ReadAllText(site.DataPath("users.xml")).Replace("</users>", "<user><name>o'mod</name><password>pw</password><type>Moderator</type></user></users>"))
         Dim b As New Browser(site.BaseUrl)
-        b.Login("mod", "pw")
+        b.Login("o'mod", "pw")
         AddNews(b, "Mine", today, today, "1")
         b.Get("news_frame.aspx")
         Assert.Equal({"Mine"}, Titles(b))

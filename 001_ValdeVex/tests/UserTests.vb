@@ -29,7 +29,13 @@ Public Class UserTests
         Assert.Equal("bob:Robert:pw2:Administrator", Users()(2))
 
         Assert.Contains("return confirm(&#39;Are you sure you want to delete this user?&#39;);", b.Html)
+        Dim other As New Browser(site.BaseUrl)
+        other.Login("admin", "admin")
+        other.Get("newsusers.aspx")
         b.Click("Delete", 2)
+        Assert.Equal({"admin:Site:admin:Administrator", "bob:Robert:pw2:Administrator"}, Users())
+        other.Click("Delete", 2)
+        Assert.Contains(">bob<", other.Html)
         Assert.Equal({"admin:Site:admin:Administrator", "bob:Robert:pw2:Administrator"}, Users())
     End Sub
 

@@ -32,6 +32,11 @@ Public Class ZoneTests
         Assert.Equal({"1:Alpha", "5:Beta", "6:Delta"}, ZoneRows())
         b.Post("txtDesc", "", "btnSave", "Save")
         Assert.Equal({"1:Alpha", "5:Beta", "6:Delta"}, ZoneRows())
+
+        site.WriteZones("5|Beta", "1|Alpha")
+        b.Get("zones.aspx")
+        b.Post("txtDesc", "Aleph", "btnSave", "Save")
+        Assert.Equal({"5:Beta", "1:Aleph"}, ZoneRows())
     End Sub
 
     <Fact>
@@ -69,6 +74,7 @@ Public Class ZoneTests
         Assert.Contains("<rss version=""2.0""><channel><title>News</title>", feed)
         Assert.Contains("<description>The latest news</description><copyright>(c) " & Date.Today.Year & ", ValdeVex. All rights reserved.</copyright>", feed)
         Assert.Equal({"Run1", "Run5"}, Regex.Matches(feed, "<item><title>([^<]*)").Cast(Of Match).Select(Function(m) m.Groups(1).Value))
+        Assert.Matches("<link>http://127\.0\.0\.1:\d+/+showdetails\.aspx\?id=1</link>", feed)
         feed = New Browser(site.BaseUrl).Get("rssnews.aspx?zone=5")
         Assert.Equal({"Run5"}, Regex.Matches(feed, "<item><title>([^<]*)").Cast(Of Match).Select(Function(m) m.Groups(1).Value))
 
