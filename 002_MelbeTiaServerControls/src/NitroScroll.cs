@@ -84,7 +84,7 @@ namespace MelbeTia.ServerControls
 
 		[
 		Category("Appearance"),
-		DefaultValue(typeof(Color),"System.Drawing.Color.White"),
+		DefaultValue(typeof(Color),"Black"),
 		Description("If mode is set to Fade or FadeAndScroll then this is the color that the fade sequence will end at."),
 		TypeConverter(typeof(WebColorConverter)),
 		Bindable(true)
@@ -93,8 +93,6 @@ namespace MelbeTia.ServerControls
 		{
 			get
 			{
-				// Falls back to Black even though the DefaultValue attribute says White, so the
-				// designer and the runtime disagree about the unset value.
 				if(ViewState["FadeEndColor"] == null)
 					return Color.Black;
 				else
@@ -569,6 +567,7 @@ namespace MelbeTia.ServerControls
 					byte[] bytes = new byte[fs.Length];
 					fs.Read(bytes, 0, bytes.Length);
 					char[] charArray = new char[fs.Length];
+					fs.Close();
 					// Each byte becomes one char, so the script has to be single-byte text;
 					// multi-byte UTF-8 would come out garbled.
 					for (int i=0;i<bytes.Length;i++)

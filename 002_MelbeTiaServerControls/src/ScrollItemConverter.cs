@@ -37,9 +37,8 @@ namespace MelbeTia.ServerControls
 				{
 					return new ScrollItemState();
 				}
-				// Splits on the first character of the culture's list separator and accepts
-				// exactly one field, so text that contains that character is rejected.
-				string[] textArray = text.Split(culture.TextInfo.ListSeparator[0]);
+				// The state has one field, so the whole string is its text, list separators included.
+				string[] textArray = new string[1] { text };
 				if (textArray.Length != 1)
 				{
 					throw new ArgumentException("Invalid ScrollItemState", "value");

@@ -55,11 +55,15 @@ namespace MelbeTia.ServerControls
         
 		public void LoadFromString(string value)
 		{
-			// An empty string leaves the current text as it is instead of clearing it.
+			// An empty string is an empty state and clears the text.
 			if (value.Length != 0)
 			{
 				ScrollItemState state1 = (ScrollItemState)TypeDescriptor.GetConverter(typeof(ScrollItemState)).ConvertFromInvariantString(null, value);
 				_text = state1.Text;
+			}
+			else
+			{
+				_text = string.Empty;
 			}
 		}
 			

@@ -40,15 +40,25 @@ public class ScrollItemTests
 	public void StateConvertsToTextAndBack()
 	{
 		ScrollItemState state = new ScrollItemState();
-		state.LoadFromString(new ScrollItemState("news").SaveToString());
-		Assert.Equal("news", state.Text);
+		state.LoadFromString(new ScrollItemState("news, today").SaveToString());
+		Assert.Equal("news, today", state.Text);
 		state.LoadFromString("");
-		Assert.Equal("news", state.Text);
+		Assert.Equal("", state.Text);
 
 		TypeConverter converter = new ScrollItemConverter();
 		Assert.True(((ScrollItemState)converter.ConvertFrom(null, CultureInfo.InvariantCulture, "")).IsEmpty);
 		Assert.Equal("", converter.ConvertTo(null, CultureInfo.InvariantCulture, new ScrollItemState(), typeof(string)));
 		CultureInfo swedish = new CultureInfo("sv-SE");
-		Assert.Throws<ArgumentException>(() => converter.ConvertFrom(null, swedish, "a" + swedish.TextInfo.ListSeparator + "b"));
+		Assert.Equal("a" + swedish.TextInfo.ListSeparator + "b", ((ScrollItemState)converter.ConvertFrom(null, swedish, "a" + swedish.TextInfo.ListSeparator + "b")).Text);
+	}
+
+	[Fact]
+	public void UnsetFadeEndColorIsTheDeclaredDefault()
+	{
+		PropertyDescriptor endColor = TypeDescriptor.GetProperties(typeof(NitroScroll))["FadeEndColor"];
+		NitroScroll scroll = new NitroScroll();
+		Assert.False(endColor.ShouldSerializeValue(scroll));
+		scroll.FadeEndColor = System.Drawing.Color.White;
+		Assert.True(endColor.ShouldSerializeValue(scroll));
 	}
 }
