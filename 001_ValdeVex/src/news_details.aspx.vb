@@ -132,6 +132,11 @@ Public Class NewsDetails
 
           End If
 
+          If Session("user") = "" Then
+              Session.Abandon()
+              Response.Redirect("timeout.aspx")
+          End If
+
           If rowIndex = -1 Then
               Dim newID As Integer
               If dvDetails_.Count > 0 Then
@@ -156,10 +161,6 @@ Public Class NewsDetails
               drTitle(5) = todate.SelectedDate.ToShortDateString
               drTitle(6) = news_source.Text
 
-              If Session("user") = "" Then
-                  Session.Abandon()
-                  Response.Redirect("timeout.aspx")
-              End If
               drTitle(7) = Session("user").ToString()
               drTitle(8) = show_zones.SelectedItem.Value
 
@@ -178,10 +179,6 @@ Public Class NewsDetails
 
               dsDetails_.Tables("newsitem").Rows(rowIndex)("newscontent") = FCKeditor1.Value
               dsDetails_.Tables("newsitem").Rows(rowIndex)("newssource") = news_source.Text
-              If Session("user") = "" Then
-                  Session.Abandon()
-                  Response.Redirect("timeout.aspx")
-              End If
               dsDetails_.Tables("newsitem").Rows(rowIndex)("user") = Session("user").ToString()
 
               dsDetails_.Tables("newsitem").Rows(rowIndex)("zone") = show_zones.SelectedItem.Value

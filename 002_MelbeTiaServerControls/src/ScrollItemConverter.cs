@@ -38,14 +38,9 @@ namespace MelbeTia.ServerControls
 					return new ScrollItemState();
 				}
 				// The state has one field, so the whole string is its text, list separators included.
-				string[] textArray = new string[1] { text };
-				if (textArray.Length != 1)
-				{
-					throw new ArgumentException("Invalid ScrollItemState", "value");
-				}
 				TypeConverter converter1 = TypeDescriptor.GetConverter(typeof(string));
 				return new ScrollItemState(
-					(string)converter1.ConvertFromString(context, culture, textArray[0]));
+					(string)converter1.ConvertFromString(context, culture, text));
 			}
 			return base.ConvertFrom(context, culture, value);
 		}

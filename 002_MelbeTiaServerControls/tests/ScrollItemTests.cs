@@ -49,7 +49,8 @@ public class ScrollItemTests
 		Assert.True(((ScrollItemState)converter.ConvertFrom(null, CultureInfo.InvariantCulture, "")).IsEmpty);
 		Assert.Equal("", converter.ConvertTo(null, CultureInfo.InvariantCulture, new ScrollItemState(), typeof(string)));
 		CultureInfo swedish = new CultureInfo("sv-SE");
-		Assert.Equal("a" + swedish.TextInfo.ListSeparator + "b", ((ScrollItemState)converter.ConvertFrom(null, swedish, "a" + swedish.TextInfo.ListSeparator + "b")).Text);
+		string listed = "a" + swedish.TextInfo.ListSeparator + "b";
+		Assert.Equal(listed, ((ScrollItemState)converter.ConvertFrom(null, swedish, listed)).Text);
 	}
 
 	[Fact]
