@@ -6,7 +6,7 @@ Imports System.Web
 Imports System.Web.UI
 
 Public Class UserRegistration : Inherits Page
-    Dim dsuser As Object = New DataSet
+    Dim dsuser As New DataSet
     Protected dvuser As DataView
     Dim rowindex As Integer
     Dim userTable As DataTable

@@ -104,16 +104,16 @@ Public Class NewsDetails
       Dim rowIndex As Integer
       If Page.IsValid Then
           dataID = CType(news_id.Text, Integer)
-          Dim dsDetails_ As New DataSet()
-          Dim dvDetails_ As DataView
+          Dim dsNews As New DataSet()
+          Dim dvNews As DataView
 
-          dsDetails_.ReadXml(MapPath("data/news.xml"))
-          dvDetails_ = New DataView(dsDetails_.Tables("newsitem"))
+          dsNews.ReadXml(MapPath("data/news.xml"))
+          dvNews = New DataView(dsNews.Tables("newsitem"))
 
-          If dvDetails_.Count > 0 Then
-              dvDetails_.Sort = "newsid"
-              rowIndex = dvDetails_.Find(dataID)
-              If rowIndex <> -1 Then rowIndex = dsDetails_.Tables("newsitem").Rows.IndexOf(dvDetails_(rowIndex).Row)
+          If dvNews.Count > 0 Then
+              dvNews.Sort = "newsid"
+              rowIndex = dvNews.Find(dataID)
+              If rowIndex <> -1 Then rowIndex = dsNews.Tables("newsitem").Rows.IndexOf(dvNews(rowIndex).Row)
 
           Else
               Dim nTable As New DataTable("newsitem")
@@ -127,7 +127,7 @@ Public Class NewsDetails
               nTable.Columns.Add("newssource")
               nTable.Columns.Add("user")
               nTable.Columns.Add("zone")
-              dsDetails_.Tables.Add(nTable)
+              dsNews.Tables.Add(nTable)
               rowIndex = -1
 
           End If
@@ -139,52 +139,52 @@ Public Class NewsDetails
 
           If rowIndex = -1 Then
               Dim newID As Integer
-              If dvDetails_.Count > 0 Then
+              If dvNews.Count > 0 Then
                   newID = 1
-                  For Each drvNews As DataRowView In dvDetails_
+                  For Each drvNews As DataRowView In dvNews
                       If CType(drvNews("newsid"), Integer) >= newID Then newID = CType(drvNews("newsid"), Integer) + 1
                   Next
               Else
                   newID = 1
               End If
 
-              Dim drTitle As DataRow
-              drTitle = dsDetails_.Tables("newsitem").NewRow()
-              drTitle(0) = newID
-              drTitle(1) = news_titel.Text
+              Dim newRow As DataRow
+              newRow = dsNews.Tables("newsitem").NewRow()
+              newRow(0) = newID
+              newRow(1) = news_titel.Text
 
-              drTitle(2) = news_sum.Text
-              drTitle(3) = FCKeditor1.Value
+              newRow(2) = news_sum.Text
+              newRow(3) = FCKeditor1.Value
 
-              drTitle(4) = [from].SelectedDate.ToShortDateString
+              newRow(4) = [from].SelectedDate.ToShortDateString
 
-              drTitle(5) = todate.SelectedDate.ToShortDateString
-              drTitle(6) = news_source.Text
+              newRow(5) = todate.SelectedDate.ToShortDateString
+              newRow(6) = news_source.Text
 
-              drTitle(7) = Session("user").ToString()
-              drTitle(8) = show_zones.SelectedItem.Value
+              newRow(7) = Session("user").ToString()
+              newRow(8) = show_zones.SelectedItem.Value
 
-              dsDetails_.Tables("newsitem").Rows.Add(drTitle)
-              dsDetails_.Tables("newsitem").AcceptChanges()
+              dsNews.Tables("newsitem").Rows.Add(newRow)
+              dsNews.Tables("newsitem").AcceptChanges()
 
               news_id.Text = CType(newID, String)
 
           Else
 
-              dsDetails_.Tables("newsitem").Rows(rowIndex)("newstitle") = news_titel.Text
-              dsDetails_.Tables("newsitem").Rows(rowIndex)("newsid") = news_id.Text
-              dsDetails_.Tables("newsitem").Rows(rowIndex)("newssum") = news_sum.Text
-              dsDetails_.Tables("newsitem").Rows(rowIndex)("datefrom") = [from].SelectedDate.ToShortDateString
-              dsDetails_.Tables("newsitem").Rows(rowIndex)("dateto") = todate.SelectedDate.ToShortDateString
+              dsNews.Tables("newsitem").Rows(rowIndex)("newstitle") = news_titel.Text
+              dsNews.Tables("newsitem").Rows(rowIndex)("newsid") = news_id.Text
+              dsNews.Tables("newsitem").Rows(rowIndex)("newssum") = news_sum.Text
+              dsNews.Tables("newsitem").Rows(rowIndex)("datefrom") = [from].SelectedDate.ToShortDateString
+              dsNews.Tables("newsitem").Rows(rowIndex)("dateto") = todate.SelectedDate.ToShortDateString
 
-              dsDetails_.Tables("newsitem").Rows(rowIndex)("newscontent") = FCKeditor1.Value
-              dsDetails_.Tables("newsitem").Rows(rowIndex)("newssource") = news_source.Text
-              dsDetails_.Tables("newsitem").Rows(rowIndex)("user") = Session("user").ToString()
+              dsNews.Tables("newsitem").Rows(rowIndex)("newscontent") = FCKeditor1.Value
+              dsNews.Tables("newsitem").Rows(rowIndex)("newssource") = news_source.Text
+              dsNews.Tables("newsitem").Rows(rowIndex)("user") = Session("user").ToString()
 
-              dsDetails_.Tables("newsitem").Rows(rowIndex)("zone") = show_zones.SelectedItem.Value
+              dsNews.Tables("newsitem").Rows(rowIndex)("zone") = show_zones.SelectedItem.Value
 
           End If
-          dsDetails_.WriteXml(MapPath("data/news.xml"))
+          dsNews.WriteXml(MapPath("data/news.xml"))
       End If
   End Sub
 

@@ -61,7 +61,7 @@ Public Class NewsFrame
 
   Public Function DisplayImage(ByVal [from] As Date, ByVal to_date As Date) As String
     Dim active As String = String.Empty
-    If Date.Parse([from]) > Date.Now.ToShortDateString Then
+    If [from] > Date.Now.ToShortDateString Then
       active = "<img src='images/comming.gif' alt='Comming' border='0' />"
     ElseIf [from] <= Date.Now.ToShortDateString And to_date >= Date.Now.ToShortDateString Then
       active = "<img src='images/active.gif' alt='Active' border='0' />"

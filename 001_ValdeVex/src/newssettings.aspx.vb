@@ -227,7 +227,7 @@ Inherits System.Web.UI.Page
             If rowIndex = -1 Then 'adding row
                 ' The zone value must be whole-number text, because the assignment converts it to
                 ' Integer.
-                Dim newZoneRowID As Integer = CStr(cmbZones.SelectedItem.Value)
+                Dim newZoneRowID As Integer = cmbZones.SelectedItem.Value
                 Dim newRow As DataRow
                 newRow = dsSettings.Tables("zone").NewRow
 

@@ -79,8 +79,8 @@ Public Class NewsUsers
     End Sub
 
     Sub UserGrid_EditCommand(ByVal sender As Object, ByVal e As DataGridCommandEventArgs)
-        Dim x As Label = CType(e.Item.FindControl("lbltype"), Label)
-        starttype = x.Text
+        Dim typeLabel As Label = CType(e.Item.FindControl("lbltype"), Label)
+        starttype = typeLabel.Text
         UserGrid.EditItemIndex = e.Item.ItemIndex
         BindGrid()
     End Sub
@@ -91,7 +91,7 @@ Public Class NewsUsers
     End Sub
 
     Sub UserGrid_DeleteCommand(ByVal sender As Object, ByVal e As DataGridCommandEventArgs)
-        Dim strName As String = Convert.ToString(e.Item.Cells(0).Text)
+        Dim strName As String = e.Item.Cells(0).Text
         DeleteUser(strName)
     End Sub
 
@@ -107,14 +107,13 @@ Public Class NewsUsers
 
     Sub UserGrid_UpdateCommand(ByVal sender As Object, ByVal e As DataGridCommandEventArgs)
 
-        Dim strName As String = Convert.ToString(e.Item.Cells(0).Text)
+        Dim strName As String = e.Item.Cells(0).Text
         Dim first As String = CType(e.Item.Cells(1).Controls(0), TextBox).Text
         Dim last As String = CType(e.Item.Cells(2).Controls(0), TextBox).Text
         Dim password As String = CType(e.Item.Cells(4).Controls(0), TextBox).Text
         Dim email As String = CType(e.Item.Cells(3).Controls(0), TextBox).Text
         Dim cmb As DropDownList = CType(e.Item.FindControl("cmbtype"), DropDownList)
-        Dim [type] As String = cmb.SelectedItem.Value
-        Dim usertype As String = [type]
+        Dim usertype As String = cmb.SelectedItem.Value
         If Session("User_Type") <> "Administrator" Then
             usertype = CStr(Session("User_Type"))
         End If

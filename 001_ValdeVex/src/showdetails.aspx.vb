@@ -33,8 +33,6 @@ Protected WithEvents Button1 As System.Web.UI.WebControls.Button
 	Private dvDetails As DataView
 	Private fontsize, showdates, allowemail As Integer
 	Private bgcolor, fgcolor, fontname, smtpServer As String
-	Private col As System.Drawing.Color
-   Private fon As FontUnit
 	Private bold, italic As Boolean
 
 	Public Sub Page_Load(Sender As Object, E As EventArgs)

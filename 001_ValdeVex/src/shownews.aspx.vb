@@ -32,8 +32,6 @@ Public Class ShowNews
     Dim bold As Boolean
     Dim italic As Boolean
     Protected zone As Integer
-    Dim col As Color = New Color()
-    Dim fon As FontUnit = New FontUnit()
 
     Protected WithEvents NewsGrid As DataGrid
     Protected WithEvents BodyTag As HtmlGenericControl
@@ -127,8 +125,8 @@ Public Class ShowNews
         dsDetails.ReadXml(MapPath("data/news.xml"))
         If dsDetails.Tables.Count > 0 Then
             dvDetails = New DataView(dsDetails.Tables("newsitem"))
-            Dim getDate As String = DateTime.Now.ToShortDateString()
-            dvDetails.RowFilter = "zone = " & zone & " And datefrom <= '" & getDate & "' And dateto >= '" & getDate & "'"
+            Dim today As String = DateTime.Now.ToShortDateString()
+            dvDetails.RowFilter = "zone = " & zone & " And datefrom <= '" & today & "' And dateto >= '" & today & "'"
             If sorting = 0 Then
                 dvDetails.Sort = "datefrom asc"
             Else

@@ -88,30 +88,30 @@ Public Class Zones
                 rowIndex = dvZones.Find(id)
                 If rowIndex <> -1 Then rowIndex = dsZones.Tables("zone").Rows.IndexOf(dvZones(rowIndex).Row)
             Else
-                Dim dtCategory As New DataTable("zone")
-                dtCategory.Columns.Add("id")
-                dtCategory.Columns.Add("description")
-                dsZones.Tables.Add(dtCategory)
+                Dim zoneTable As New DataTable("zone")
+                zoneTable.Columns.Add("id")
+                zoneTable.Columns.Add("description")
+                dsZones.Tables.Add(zoneTable)
                 rowIndex = -1
             End If
             If rowIndex = -1 Then
-                Dim GetId As Integer
+                Dim newId As Integer
                 If dvZones.Count > 0 Then
-                    GetId = 1
+                    newId = 1
                     For Each zoneRow As DataRowView In dvZones
-                        If CInt(zoneRow.Item("id")) >= GetId Then GetId = CInt(zoneRow.Item("id")) + 1
+                        If CInt(zoneRow.Item("id")) >= newId Then newId = CInt(zoneRow.Item("id")) + 1
                     Next
                 Else
-                    GetId = 1
+                    newId = 1
                 End If
-                Dim addcat As DataRow = dsZones.Tables("zone").NewRow()
-                addcat(0) = GetId
-                addcat(1) = txtDesc.Text
+                Dim newZone As DataRow = dsZones.Tables("zone").NewRow()
+                newZone(0) = newId
+                newZone(1) = txtDesc.Text
                 If Session("user") = "" Then
                     Session.Abandon()
                     Response.Redirect("timeout.aspx")
                 End If
-                dsZones.Tables("zone").Rows.Add(addcat)
+                dsZones.Tables("zone").Rows.Add(newZone)
                 dsZones.Tables("zone").AcceptChanges()
             Else
                 dsZones.Tables("zone").Rows(rowIndex).Item("description") = txtDesc.Text
