@@ -303,10 +303,10 @@ namespace MelbeTia.ServerControls
 				HttpBrowserCapabilities bc = Page.Request.Browser;
 				// The browser must report ECMAScript 1.2 or later and a major version of at least
 				// 5; both must hold.
-				bool isJavaEnabled = bc.EcmaScriptVersion.CompareTo(new Version(1, 2)) >= 0;
+				bool isJavaScriptEnabled = bc.EcmaScriptVersion.CompareTo(new Version(1, 2)) >= 0;
 				bool isDhtmlVersion = bc.MajorVersion >= 5;
 				// ecmascript 1.2 is js 1.2 or greater
-				result = isJavaEnabled && isDhtmlVersion;
+				result = isJavaScriptEnabled && isDhtmlVersion;
 			}
 
 
@@ -432,7 +432,6 @@ namespace MelbeTia.ServerControls
 				// script with its unit still attached.
 				AddProp("Height", Height.ToString().Replace("px",""));
 
-				int i = 0;
 				foreach (ScrollItem item in _scrollItems)
 				{
 					if (item.Visible)
@@ -460,8 +459,6 @@ namespace MelbeTia.ServerControls
 						Controls.Add(panel);
 						AddProp("Panel", panel.ClientID);
 
-						i ++;
-
 					}
 				}
 
@@ -476,25 +473,25 @@ namespace MelbeTia.ServerControls
 				{
 					// Index into the visible items, kept in ViewState across postbacks; if it runs
 					// past the end, because items were hidden or removed, it wraps back to 0.
-					int count = 0;
+					int currentIndex = 0;
 					if (ViewState["CurrentItem"] != null)
 					{
-						count = Convert.ToInt32(ViewState["CurrentItem"]);
+						currentIndex = Convert.ToInt32(ViewState["CurrentItem"]);
 					}
-					if (count >= GetNumItems())
-						count = 0;
+					if (currentIndex >= GetNumItems())
+						currentIndex = 0;
 	            	
 					Label panel = new Label();
 
 					ScrollItem current = null;
 					int visibleIndex = 0;
-					// Walks the visible items only, so count is a position among visible items,
-					// not an index into the collection.
+					// Walks the visible items only, so currentIndex is a position among visible
+					// items, not an index into the collection.
 					foreach (ScrollItem item in _scrollItems)
 					{
 						if (!item.Visible)
 							continue;
-						if (visibleIndex == count)
+						if (visibleIndex == currentIndex)
 						{
 							current = item;
 							break;
@@ -515,7 +512,7 @@ namespace MelbeTia.ServerControls
 					}
 
 					// The LinkButton has no handler of its own. Its postback simply rebuilds the
-					// control, and the count stored below brings up the next item.
+					// control, and the index stored below brings up the next item.
 					if (ScriptlessShowNavigation)
 					{
 						lit = new Literal();
@@ -533,8 +530,8 @@ namespace MelbeTia.ServerControls
                 
 					// The index stored is the next one to show, so every render moves the rotation
 					// forward by one.
-					count ++;
-					ViewState["CurrentItem"] = count;
+					currentIndex ++;
+					ViewState["CurrentItem"] = currentIndex;
 				}
 			}
 		}

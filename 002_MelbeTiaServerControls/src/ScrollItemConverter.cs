@@ -38,9 +38,9 @@ namespace MelbeTia.ServerControls
 					return new ScrollItemState();
 				}
 				// The state has one field, so the whole string is its text, list separators included.
-				TypeConverter converter1 = TypeDescriptor.GetConverter(typeof(string));
+				TypeConverter stringConverter = TypeDescriptor.GetConverter(typeof(string));
 				return new ScrollItemState(
-					(string)converter1.ConvertFromString(context, culture, text));
+					(string)stringConverter.ConvertFromString(context, culture, text));
 			}
 			return base.ConvertFrom(context, culture, value);
 		}
@@ -59,16 +59,16 @@ namespace MelbeTia.ServerControls
 					// converts back to an empty state.
 					return string.Empty;
 				}
-				ScrollItemState state1 = (ScrollItemState)value;
-				if (state1.IsEmpty)
+				ScrollItemState state = (ScrollItemState)value;
+				if (state.IsEmpty)
 				{
 					return string.Empty;
 				}
 				// Fetches the int converter even though Text is a string.
-				TypeConverter converter1 = TypeDescriptor.GetConverter(typeof(int));
+				TypeConverter intConverter = TypeDescriptor.GetConverter(typeof(int));
 				return string.Join(culture.TextInfo.ListSeparator, new string[1] 
 				{
-					converter1.ConvertToString(context, culture, state1.Text)
+					intConverter.ConvertToString(context, culture, state.Text)
 				});
 			}
 			return base.ConvertTo(context, culture, value, destinationType);

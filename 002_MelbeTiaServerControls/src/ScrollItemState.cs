@@ -58,8 +58,8 @@ namespace MelbeTia.ServerControls
 			// An empty string is an empty state and clears the text.
 			if (value.Length != 0)
 			{
-				ScrollItemState state1 = (ScrollItemState)TypeDescriptor.GetConverter(typeof(ScrollItemState)).ConvertFromInvariantString(null, value);
-				_text = state1.Text;
+				ScrollItemState state = (ScrollItemState)TypeDescriptor.GetConverter(typeof(ScrollItemState)).ConvertFromInvariantString(null, value);
+				_text = state.Text;
 			}
 			else
 			{
